@@ -1,0 +1,4 @@
+Public Class Form1
+    Inherits System.Windows.Forms.Form
+    Friend WithEvents Timer1 As New System.Windows.Forms.Timer()
+End Class
