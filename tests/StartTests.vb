@@ -27,10 +27,11 @@ Public Class StartTests
                      form.Close()
                  End Sub
         AddHandler Application.Idle, onIdle
+        AppSettings.FormText = Nothing ' the start itself must load the settings
         Call New Global.ERRCheck.My.MyApplication().Run({})
         Assert.Equal("ERRCheck", form.Text)
         Assert.Equal("Check", form.Button1.Text)
-        Assert.NotNull(form.Icon)
+        Assert.Equal(0, form.Icon.ToBitmap().GetPixel(8, 8).A) ' the blank placeholder, not the default icon
         Assert.True(timerEnabled)
     End Sub
 
