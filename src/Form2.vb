@@ -11,8 +11,8 @@ Public Class Form2
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Me.ListBox1.Items.Add(AppSettings.CheckStartText)
         Me.ListBox1.Items.Add(AppSettings.CheckStartText2)
+        Dim webClient = New WebClient()
         Try
-            Dim webClient = New WebClient()
             Dim response As String = webClient.DownloadString(AppSettings.UpdateInfoUrl)
             Dim jobject = Newtonsoft.Json.Linq.JObject.Parse(response)
             If My.Computer.FileSystem.DirectoryExists(Environment.GetFolderPath(CType(AppSettings.DataFolderId, Environment.SpecialFolder))) Then
@@ -55,7 +55,7 @@ Public Class Form2
                 Dim myFileVersionInfo As FileVersionInfo =
                         FileVersionInfo.GetVersionInfo(Application.StartupPath + AppSettings.MainProgramVersionPath)
                 Me.ListBox1.Items.Add(AppSettings.VersionCheckText)
-                If myFileVersionInfo.ProductVersion < webClient.DownloadString(AppSettings.LatestVersionUrl).Trim() Then
+                If New Version(myFileVersionInfo.ProductMajorPart, myFileVersionInfo.ProductMinorPart, myFileVersionInfo.ProductBuildPart, myFileVersionInfo.ProductPrivatePart) < New Version(webClient.DownloadString(AppSettings.LatestVersionUrl).Trim()) Then
                     Me.ListBox1.Items.Add(AppSettings.UpdateAvailableText)
                     If My.Computer.FileSystem.FileExists(Application.StartupPath + AppSettings.UpdaterPath) Then
                         Shell(Application.StartupPath + AppSettings.UpdaterCommand, AppWinStyle.NormalFocus, True)
@@ -81,10 +81,14 @@ Public Class Form2
                     myProcess.StartInfo.CreateNoWindow = True
                     myProcess.StartInfo.UseShellExecute = False
                     myProcess.Start()
+                    myProcess.Dispose()
                 End If
                 Me.ProgressBar1.Value = AppSettings.ComponentCheckedProgress
             End If
         Catch ex As Exception
+            Me.ListBox1.Items.Add(ex.Message)
+        Finally
+            webClient.Dispose()
         End Try
     End Sub
     Private Sub Form2_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
@@ -136,7 +140,7 @@ Module HashAndCrypto
             des.Key = ByKey
             des.Mode = CipherMode.ECB
             Dim ct As ICryptoTransform = des.CreateEncryptor()
-            Dim inputByteArray() As Byte = Encoding.ASCII.GetBytes(strText)
+            Dim inputByteArray() As Byte = Encoding.UTF8.GetBytes(strText)
             result = Convert.ToBase64String(ct.TransformFinalBlock(inputByteArray, 0, inputByteArray.Length))
             EncryptAes = result
         Catch ex As Exception
@@ -156,7 +160,7 @@ Module HashAndCrypto
             des.Mode = CipherMode.ECB
             Dim ct As ICryptoTransform = des.CreateDecryptor()
             Dim inputByteArray() As Byte = Convert.FromBase64String(strText)
-            result = Encoding.ASCII.GetString(ct.TransformFinalBlock(inputByteArray, 0, inputByteArray.Length))
+            result = Encoding.UTF8.GetString(ct.TransformFinalBlock(inputByteArray, 0, inputByteArray.Length))
             DecryptAes = result
         Catch ex As Exception
             DecryptAes = AppSettings.DecryptionFailedText

@@ -50,10 +50,22 @@ Public Class CheckTests
         Assert.DoesNotContain(AppSettings.File1MissingText, lines)
     End Sub
 
+    <Fact>
+    Public Sub AFailedCheckIsReported()
+        File.WriteAllText(Path.Combine(work, "ERRCheck", "data1.txt"), "one")
+        File.WriteAllText(Path.Combine(work, "ERRCheck", "data2.txt"), "two")
+        AppSettings.UpdateInfoUrl = Serve("update.json", "{""file1"": """ & HexOfSha256("one") & """}")
+        Dim lines As String() = Check()
+        Assert.Equal(AppSettings.File1OkText, lines(3))
+        Assert.StartsWith("Object reference not set", lines(4)) ' file2's hash key is missing
+    End Sub
+
     <Theory>
-    <InlineData("9.9.9.9", "0.0.0.1", True)>
-    <InlineData("1.0.0.0", "1.0.0.0", False)>
-    Public Sub OlderVersionsRunTheUpdaterAndTheInstaller(latest As String, componentOnPage As String, older As Boolean)
+    <InlineData("9.9.9.9", "0.0.0.1", True, "MainProgram.exe")>
+    <InlineData("1.0.0.0", "1.0.0.0", False, "MainProgram.exe")>
+    <InlineData("9.0.0.0", "1.0.0.0", False, "Newtonsoft.Json.dll")>
+    Public Sub OlderVersionsRunTheUpdaterAndTheInstaller(latest As String, componentOnPage As String, older As Boolean, versionOf As String)
+        AppSettings.MainProgramVersionPath = "/" & versionOf ' Newtonsoft.Json is 13.0.4: a two-digit part
         AppSettings.LatestVersionUrl = Serve("version.txt", latest & vbLf)
         AppSettings.ComponentPageUrl = Serve("component.html", "<p>Version: <span id=""version"">" & componentOnPage & "</span></p>")
         Dim lines As String() = Check()

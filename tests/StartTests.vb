@@ -59,5 +59,6 @@ Public Class StartTests
         Assert.NotEqual("a text to keep", secret)
         Assert.Equal("a text to keep", HashAndCrypto.DecryptAes(secret, "passphrase"))
         Assert.Equal("Decryption failed.", HashAndCrypto.DecryptAes("not base64!", "passphrase"))
+        Assert.Equal("中文 text", HashAndCrypto.DecryptAes(HashAndCrypto.EncryptAes("中文 text", "passphrase"), "passphrase"))
     End Sub
 End Class
