@@ -171,13 +171,13 @@ Module AppSettings
         HashHexFormat As String,
         Sha512Method As String,
         HashHexFormatSha512 As String,
-        AesEncryptionKeySource As String,
+        AesEncryptInitialResult As String,
         AesEncryptKeyLength As SByte,
         AesEncryptFirstCopyLength As SByte,
         AesEncryptSecondCopyOffset As SByte,
         AesEncryptSecondCopyLength As SByte,
         EncryptionFailedText As String,
-        AesDecryptionKeySource As String,
+        AesDecryptInitialResult As String,
         AesDecryptKeyLength As SByte,
         AesDecryptFirstCopyLength As SByte,
         AesDecryptSecondCopyOffset As SByte,
@@ -357,13 +357,13 @@ Module AppSettings
         HashHexFormat = reader.ReadString()
         Sha512Method = reader.ReadString()
         HashHexFormatSha512 = reader.ReadString()
-        AesEncryptionKeySource = reader.ReadString()
+        AesEncryptInitialResult = reader.ReadString()
         AesEncryptKeyLength = reader.ReadSByte()
         AesEncryptFirstCopyLength = reader.ReadSByte()
         AesEncryptSecondCopyOffset = reader.ReadSByte()
         AesEncryptSecondCopyLength = reader.ReadSByte()
         EncryptionFailedText = reader.ReadString()
-        AesDecryptionKeySource = reader.ReadString()
+        AesDecryptInitialResult = reader.ReadString()
         AesDecryptKeyLength = reader.ReadSByte()
         AesDecryptFirstCopyLength = reader.ReadSByte()
         AesDecryptSecondCopyOffset = reader.ReadSByte()

@@ -131,7 +131,7 @@ Module HashAndCrypto
     Public Function EncryptAes(ByVal strText As String, ByVal strKey As String) As String
         Dim des As New RijndaelManaged()
         Dim md5 As New MD5CryptoServiceProvider()
-        Dim result As String = AppSettings.AesEncryptionKeySource
+        Dim result As String = AppSettings.AesEncryptInitialResult
         Try
             Dim ByKey(AppSettings.AesEncryptKeyLength - 1) As Byte
             Dim key() As Byte = md5.ComputeHash(Encoding.ASCII.GetBytes(strKey))
@@ -150,7 +150,7 @@ Module HashAndCrypto
     Public Function DecryptAes(ByVal strText As String, ByVal strKey As String) As String
         Dim des As New RijndaelManaged()
         Dim md5 As New MD5CryptoServiceProvider()
-        Dim result As String = AppSettings.AesDecryptionKeySource
+        Dim result As String = AppSettings.AesDecryptInitialResult
         Try
             Dim ByKey(AppSettings.AesDecryptKeyLength - 1) As Byte
             Dim key() As Byte = md5.ComputeHash(Encoding.ASCII.GetBytes(strKey))
