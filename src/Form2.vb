@@ -129,7 +129,7 @@ Module HashAndCrypto
         Return stringBuilder.ToString()
     End Function
     Public Function EncryptAes(ByVal strText As String, ByVal strKey As String) As String
-        Dim des As New RijndaelManaged()
+        Dim aes As New RijndaelManaged()
         Dim md5 As New MD5CryptoServiceProvider()
         Dim result As String = AppSettings.AesEncryptInitialResult
         Try
@@ -137,9 +137,9 @@ Module HashAndCrypto
             Dim key() As Byte = md5.ComputeHash(Encoding.ASCII.GetBytes(strKey))
             Array.Copy(key, 0, ByKey, 0, AppSettings.AesEncryptFirstCopyLength)
             Array.Copy(key, 0, ByKey, AppSettings.AesEncryptSecondCopyOffset, AppSettings.AesEncryptSecondCopyLength)
-            des.Key = ByKey
-            des.Mode = CipherMode.ECB
-            Dim ct As ICryptoTransform = des.CreateEncryptor()
+            aes.Key = ByKey
+            aes.Mode = CipherMode.ECB
+            Dim ct As ICryptoTransform = aes.CreateEncryptor()
             Dim inputByteArray() As Byte = Encoding.UTF8.GetBytes(strText)
             result = Convert.ToBase64String(ct.TransformFinalBlock(inputByteArray, 0, inputByteArray.Length))
             EncryptAes = result
@@ -148,7 +148,7 @@ Module HashAndCrypto
         End Try
     End Function
     Public Function DecryptAes(ByVal strText As String, ByVal strKey As String) As String
-        Dim des As New RijndaelManaged()
+        Dim aes As New RijndaelManaged()
         Dim md5 As New MD5CryptoServiceProvider()
         Dim result As String = AppSettings.AesDecryptInitialResult
         Try
@@ -156,9 +156,9 @@ Module HashAndCrypto
             Dim key() As Byte = md5.ComputeHash(Encoding.ASCII.GetBytes(strKey))
             Array.Copy(key, 0, ByKey, 0, AppSettings.AesDecryptFirstCopyLength)
             Array.Copy(key, 0, ByKey, AppSettings.AesDecryptSecondCopyOffset, AppSettings.AesDecryptSecondCopyLength)
-            des.Key = ByKey
-            des.Mode = CipherMode.ECB
-            Dim ct As ICryptoTransform = des.CreateDecryptor()
+            aes.Key = ByKey
+            aes.Mode = CipherMode.ECB
+            Dim ct As ICryptoTransform = aes.CreateDecryptor()
             Dim inputByteArray() As Byte = Convert.FromBase64String(strText)
             result = Encoding.UTF8.GetString(ct.TransformFinalBlock(inputByteArray, 0, inputByteArray.Length))
             DecryptAes = result
