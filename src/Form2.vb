@@ -111,8 +111,8 @@ Module HashAndCrypto
         Dim Bytes() As Byte = CallByName(Encoding.UTF8, AppSettings.Sha256Method, CallType.Method, input)
         Dim hashedValue() As Byte = mySHA256.ComputeHash(Bytes)
         Dim stringBuilder As New StringBuilder
-        For _item = 0 To hashedValue.Length - 1
-            stringBuilder.Append(hashedValue(_item).ToString(AppSettings.HashHexFormat))
+        For i = 0 To hashedValue.Length - 1
+            stringBuilder.Append(hashedValue(i).ToString(AppSettings.HashHexFormat))
 
         Next
         Return stringBuilder.ToString()
@@ -122,8 +122,8 @@ Module HashAndCrypto
         Dim Bytes() As Byte = CallByName(Encoding.UTF8, AppSettings.Sha512Method, CallType.Method, input)
         Dim hashedValue() As Byte = mySHA512.ComputeHash(Bytes)
         Dim stringBuilder As New StringBuilder
-        For _item = 0 To hashedValue.Length - 1
-            stringBuilder.Append(hashedValue(_item).ToString(AppSettings.HashHexFormatSha512))
+        For i = 0 To hashedValue.Length - 1
+            stringBuilder.Append(hashedValue(i).ToString(AppSettings.HashHexFormatSha512))
 
         Next
         Return stringBuilder.ToString()
