@@ -168,7 +168,7 @@ Module AppSettings
         LauncherPath As String,
         LauncherCommand As String,
         Sha256Method As String,
-        HashHexFormat As String,
+        HashHexFormatSha256 As String,
         Sha512Method As String,
         HashHexFormatSha512 As String,
         AesEncryptInitialResult As String,
@@ -354,7 +354,7 @@ Module AppSettings
         LauncherPath = reader.ReadString()
         LauncherCommand = reader.ReadString()
         Sha256Method = reader.ReadString()
-        HashHexFormat = reader.ReadString()
+        HashHexFormatSha256 = reader.ReadString()
         Sha512Method = reader.ReadString()
         HashHexFormatSha512 = reader.ReadString()
         AesEncryptInitialResult = reader.ReadString()

@@ -112,7 +112,7 @@ Module HashAndCrypto
         Dim hashedValue() As Byte = mySHA256.ComputeHash(Bytes)
         Dim stringBuilder As New StringBuilder
         For i = 0 To hashedValue.Length - 1
-            stringBuilder.Append(hashedValue(i).ToString(AppSettings.HashHexFormat))
+            stringBuilder.Append(hashedValue(i).ToString(AppSettings.HashHexFormatSha256))
 
         Next
         Return stringBuilder.ToString()
